@@ -81,6 +81,7 @@ Public Class clsByCheck
                 tmpProdYear = ProdYear + 1
                 FoundMovie = FindMovie(Title, OriginalTitle, tmpProdYear)
             End If
+            m_TmdbBirthYear = 0
             m_TmdbProdYear = 0
             If tmpProdYear > 0 AndAlso tmpProdYear <> ProdYear AndAlso FoundMovie = ByResponse.NoError Then m_TmdbProdYear = tmpProdYear
             Dim ByResult As ByResponse = ByResponse.NoError

@@ -163,7 +163,7 @@ Public Class DisplayWindow
                 m_DalviTra.UpdateNotification(m_ByNoteID, "Birth year list loaded", 5)
                 g_BirthYearListAvailable = True
             Else
-                m_DalviTra.AddNotification(My.Application.Info.ProductName, "Failed to load birth year list!", ucNotification.eType.Error, 15)
+                m_DalviTra.AddNotification(My.Application.Info.ProductName, "Failed to load birth year list!", ucNotification.eType.Failure, 15)
                 g_BirthYearListAvailable = False
             End If
 
@@ -490,7 +490,7 @@ Public Class DisplayWindow
             AddHandler g_BirthYear.BirthYearListLoaded, AddressOf BirthYearListLoaded
             ' The ID is kept so a successful load updates this same notification. A failure adds a
             ' separate one.
-            m_ByNoteID = m_DalviTra.AddNotification(String.Empty, "Loading birth year list", ucNotification.eType.Info, 10)
+            m_ByNoteID = m_DalviTra.AddNotification(String.Empty, "Loading birth year list", ucNotification.eType.Normal, 10)
             g_BirthYear.Initialize()
             ' A Ping result of version 0.0 means HTTPJolie cannot be reached.
             If m_Jolie.Ping <> New Version(0, 0) Then
@@ -712,7 +712,7 @@ Public Class DisplayWindow
     ''' Leaves Load result and Exit enabled.
     ''' </summary>
     Private Sub NoJolie()
-        m_DalviTra.AddNotification(String.Empty, "HTTPJolie not available", ucNotification.eType.Error, 15)
+        m_DalviTra.AddNotification(String.Empty, "HTTPJolie not available", ucNotification.eType.Failure, 15)
         mnuOpen.IsEnabled = False
         mnuOpenLast.IsEnabled = False
         mnuSaveResult.IsEnabled = False
