@@ -184,7 +184,7 @@ Public Class clsByCheck
             Next
             If MovieListOriginal IsNot Nothing Then
                 For Each movie As TMDbLib.Objects.Search.SearchMovie In MovieListOriginal.Results
-                    If movie.Title.ToLower = Title OrElse movie.OriginalTitle.ToLower = OriginalTitle Then lstResult.Add(movie)
+                    If (movie.Title.ToLower = Title OrElse movie.OriginalTitle.ToLower = OriginalTitle) AndAlso Not lstResult.Exists(Function(m) m.Id = movie.Id) Then lstResult.Add(movie)
                 Next
             End If
             'Daarna het resultaat bepalen; The 3rd Man (1949)
