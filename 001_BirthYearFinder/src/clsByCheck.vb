@@ -167,7 +167,7 @@ Public Class clsByCheck
     End Function
     ''' <summary>
     ''' Keeps only search results whose title or original title equals the given one, ignoring case.
-    ''' More than one kept result gives MultipleMovies.
+    ''' More than one kept result gives MultipleMovies; a failed search gives MovieNotFound.
     ''' </summary>
     Private Function FindMovie(Title As String, OriginalTitle As String, Year As Integer) As ByResponse
         Dim byResult As ByResponse
@@ -199,6 +199,7 @@ Public Class clsByCheck
             End Select
         Catch ex As Exception
             clsError.ShowError(ex)
+            byResult = ByResponse.MovieNotFound
         End Try
         Return byResult
     End Function

@@ -103,11 +103,19 @@ Public Class DisplayWindow
 
     ''' <summary>
     ''' Run is called whether or not the load was cancelled, so it works on whatever
-    ''' ProfilerDictionary holds at that point.
+    ''' ProfilerDictionary holds at that point. A failed load runs nothing: its error is shown and
+    ''' the menus come back.
     ''' </summary>
     Private Sub objData_RunWorkedCompleted(sender As Object, e As RunWorkerCompletedEventArgs)
 
         Try
+            If e.Error IsNot Nothing Then
+                m_Loading = False
+                txtShowProcessing.Text = String.Empty
+                AfterLoaded()
+                Call clsError.ShowError(e.Error)
+                Exit Sub
+            End If
 
             m_Dict = m_objData.ProfilerDictionary
             m_List = m_objData.TitleList
@@ -572,7 +580,9 @@ Public Class DisplayWindow
                 Dim FlagList As New StringBuilder
                 ' OpenSubKey returns Nothing when that key is absent, which ends the export with
                 ' an error before anything is written.
-                Dim FlagPath As String = CStr(Registry.CurrentUser.OpenSubKey("Software\Invelos Software\DVD Profiler").GetValue("PathFlagSets"))
+                Dim FlagKey As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\Invelos Software\DVD Profiler")
+                Dim FlagPath As String = CStr(FlagKey.GetValue("PathFlagSets"))
+                FlagKey.Close()
                 txtStatus.Visibility = Visibility.Visible
                 Dim Reporter As IProgress(Of Integer) = New Progress(Of Integer)(Sub(value) txtStatus.Text = $"Processing {value} of {g_resultTable.Rows.Count}")
                 Await Task.Run(Sub()

@@ -54,10 +54,11 @@ Public Class ucNotification
             Return txtMessage.Text
         End Get
         Set(value)
+            m_Message = value
             txtMessage.Text = value
 
             'Falls Time geändert wurde, setz ich den Timer entsprechend an.
-            If m_TimeChanged = True Then
+            If m_TimeChanged = True AndAlso CloseTimer IsNot Nothing Then
                 CloseTimer.Stop()
                 CloseTimer.Interval = New TimeSpan(0, 0, m_Time)
                 CloseTimer.Start()

@@ -24,54 +24,59 @@ namespace BirthYear
             SortedList<string, clsByEntry> tmpList = new SortedList<string, clsByEntry>();
 
             WebRequest request = WebRequest.Create("http://www.birthyears.example/BY.html");
-            WebResponse response = request.GetResponse();
-            Stream responseStream = response.GetResponseStream();
-            StreamReader reader = new StreamReader(responseStream);
-
-            tmpList = new SortedList<string, clsByEntry>();
-
-            string Record = reader.ReadLine();
-
-            // Skips the page header up to the first line ending in ")<br>" or ")?<br>", which
-            // marks a name line.
-            while (!(Record.EndsWith(cNameEnd) || Record.EndsWith(cNameEndQ)))
+            using (WebResponse response = request.GetResponse())
+            using (Stream responseStream = response.GetResponseStream())
+            using (StreamReader reader = new StreamReader(responseStream))
             {
-                Record = reader.ReadLine();
-            }
+                tmpList = new SortedList<string, clsByEntry>();
 
-            while (Record != null)
-            {
-                clsByEntry tmpEntry = new clsByEntry();
+                string Record = reader.ReadLine();
 
-                // Consecutive name lines before the links all feed one entry: each overwrites Name
-                // and adds its birth year, so the last line's name is the one kept.
-                while (!Record.Contains(cUrlStart))
+                // Skips the page header up to the first line ending in ")<br>" or ")?<br>", which
+                // marks a name line.
+                while (!(Record.EndsWith(cNameEnd) || Record.EndsWith(cNameEndQ)))
                 {
-                    tmpEntry.Name = GetName(Record);
-                    tmpEntry.BirthYears.Add(GetBY(Record));
-
-                    Record = reader.ReadLine();
-                }
-                // All following link lines belong to the same entry.
-                while (Record.Contains(cUrlStart))
-                {
-                    tmpEntry.URL.Add(GetURL(Record));
-
                     Record = reader.ReadLine();
                 }
 
-                // Names are keyed lower-case; a later entry with the same name is dropped, so the
-                // first one read wins.
-                if (!tmpList.ContainsKey(tmpEntry.Name.ToLower()))
+                while (Record != null)
                 {
-                    tmpList.Add(tmpEntry.Name.ToLower(), tmpEntry);
-                }
+                    clsByEntry tmpEntry = new clsByEntry();
 
-                // Skips anything between entries until the next name line or the end of the
-                // stream.
-                while (Record != null && !(Record.EndsWith(cNameEnd) || Record.EndsWith(cNameEndQ)))
-                {
-                    Record = reader.ReadLine();
+                    // Name lines before the links all feed one entry: each overwrites Name and adds
+                    // its birth year, so the last line's name is the one kept. Other lines there,
+                    // such as a blank line, are skipped.
+                    while (Record != null && !Record.Contains(cUrlStart))
+                    {
+                        if (Record.EndsWith(cNameEnd) || Record.EndsWith(cNameEndQ))
+                        {
+                            tmpEntry.Name = GetName(Record);
+                            tmpEntry.BirthYears.Add(GetBY(Record));
+                        }
+
+                        Record = reader.ReadLine();
+                    }
+                    // All following link lines belong to the same entry.
+                    while (Record != null && Record.Contains(cUrlStart))
+                    {
+                        tmpEntry.URL.Add(GetURL(Record));
+
+                        Record = reader.ReadLine();
+                    }
+
+                    // Names are keyed lower-case; a later entry with the same name is dropped, so the
+                    // first one read wins.
+                    if (!tmpList.ContainsKey(tmpEntry.Name.ToLower()))
+                    {
+                        tmpList.Add(tmpEntry.Name.ToLower(), tmpEntry);
+                    }
+
+                    // Skips anything between entries until the next name line or the end of the
+                    // stream.
+                    while (Record != null && !(Record.EndsWith(cNameEnd) || Record.EndsWith(cNameEndQ)))
+                    {
+                        Record = reader.ReadLine();
+                    }
                 }
             }
 
