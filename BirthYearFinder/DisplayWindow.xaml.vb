@@ -387,7 +387,7 @@ Public Class DisplayWindow
             Else
                 txtProgress.Text = "Done!"
             End If
-            ' Stored with ToBinary; MainWindow_Loaded reads it back with Date.FromBinary.
+            ' Stored with ToBinary; DisplayWindow_Loaded reads it back with Date.FromBinary.
             clsSettings.LastRun = Now.ToBinary
             mnuOpen.IsEnabled = True
             mnuLoadResult.IsEnabled = True
@@ -466,7 +466,7 @@ Public Class DisplayWindow
     ''' Cancel keeps the window open. Window position and settings are saved only when the close
     ''' goes ahead.
     ''' </summary>
-    Private Sub MainWindow_Closing(sender As Object, e As CancelEventArgs) Handles Me.Closing
+    Private Sub DisplayWindow_Closing(sender As Object, e As CancelEventArgs) Handles Me.Closing
         Try
             Dim eSave As MessageBoxResult = QuerySave()
             Select Case eSave
@@ -488,7 +488,7 @@ Public Class DisplayWindow
         End Try
     End Sub
 
-    Private Sub MainWindow_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
+    Private Sub DisplayWindow_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         Try
             ' Collapsed while settings and the birth year list load. BirthYearListLoaded restores
             ' the window position once the list has loaded.
@@ -515,7 +515,7 @@ Public Class DisplayWindow
         End Try
     End Sub
 
-    Private Sub MainWindow_PreviewKeyDown(sender As Object, e As KeyEventArgs) Handles Me.PreviewKeyDown
+    Private Sub DisplayWindow_PreviewKeyDown(sender As Object, e As KeyEventArgs) Handles Me.PreviewKeyDown
         ' Ctrl+F and Escape apply only while the result grid tab is selected. Escape also clears
         ' the search filter.
         If multiWeb.SelectedTabIndex = 0 Then
