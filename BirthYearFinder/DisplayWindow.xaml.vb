@@ -33,11 +33,11 @@ Public Class DisplayWindow
     Private m_DalviTra As New Notification
     Private m_ByNoteID As Guid
     ''' <summary>
-    ''' Declared without a type, so this is Object. The Progress is built on the window's own
-    ''' thread, so reports made from worker tasks run ResultGrid.Add back on that thread. ResultGrid
-    ''' is read when each report runs, which is after Initialized has set it.
+    ''' The Progress is built on the window's own thread, so reports made from worker tasks run
+    ''' ResultGrid.Add back on that thread. ResultGrid is read when each report runs, which is after
+    ''' Initialized has set it.
     ''' </summary>
-    Private m_FoundProgress = New Progress(Of ucResult.sEntry)(Sub(value) ResultGrid.Add(value))
+    Private m_FoundProgress As IProgress(Of ucResult.sEntry) = New Progress(Of ucResult.sEntry)(Sub(value) ResultGrid.Add(value))
 
     Private Delegate Sub BusyDelegate(sender As Object, e As EventArgs)
 
@@ -135,9 +135,9 @@ Public Class DisplayWindow
 
     Private Sub AddEntry(Entry As ucResult.sEntry)
         Try
-            ' TryCast is needed because the field is Object. Report queues the row instead of
-            ' adding it inline, so it can appear after the worker has moved on.
-            TryCast(m_FoundProgress, IProgress(Of ucResult.sEntry)).Report(Entry)
+            ' Report queues the row instead of adding it inline, so it can appear after the worker
+            ' has moved on.
+            m_FoundProgress.Report(Entry)
         Catch ex As Exception
             Call clsError.ShowError(ex)
         End Try
@@ -352,15 +352,14 @@ Public Class DisplayWindow
     ''' </summary>
     Private Async Sub ExamineProfiles()
         Try
-            Dim Indicator As New Progress(Of Integer)(Sub(value)
-                                                           pbarLoad.Value = value
-                                                           txtProgress.Text = $"#{value} of {m_ProfilesWithBY.Count}"
-                                                           txtEstimated.Text = GetEstimated(value, m_ProfilesWithBY.Count)
-                                                       End Sub)
+            Dim Reporter As IProgress(Of Integer) = New Progress(Of Integer)(Sub(value)
+                                                                                  pbarLoad.Value = value
+                                                                                  txtProgress.Text = $"#{value} of {m_ProfilesWithBY.Count}"
+                                                                                  txtEstimated.Text = GetEstimated(value, m_ProfilesWithBY.Count)
+                                                                              End Sub)
             pbarLoad.Value = 0
             ' The bar shows the index of the profile about to be examined.
             pbarLoad.Maximum = m_ProfilesWithBY.Count - 1
-            Dim Reporter As IProgress(Of Integer) = Indicator
             Await Task.Run(Sub()
                                Dim i As Integer
                                For i = 0 To m_ProfilesWithBY.Count - 1
@@ -766,13 +765,12 @@ Public Class DisplayWindow
             ' Clears the result file name that Re-load uses.
             clsSettings.LastUsedResult = String.Empty
             m_Started = Now
-            Dim Indicator As New Progress(Of Integer)(Sub(value) pbarLoad.Value = value)
+            Dim Reporter As IProgress(Of Integer) = New Progress(Of Integer)(Sub(value) pbarLoad.Value = value)
             pbarLoad.Value = 0
             ' Reported values are indexes from 0 to Count - 1.
             pbarLoad.Maximum = m_Dict.Count - 1
             pbarLoad.Background = Brushes.AliceBlue
             pbarLoad.Foreground = Brushes.Orange
-            Dim Reporter As IProgress(Of Integer) = Indicator
             Await Task.Run(Sub()
                                For i As Integer = 0 To m_Dict.Count - 1
                                    Dim Profile As clsProfile = m_Dict.Values(i)

@@ -20,10 +20,9 @@ Public Class winFlag
     End Sub
 
     Private Sub chkMismatch_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles chkMultiple.Click, chkNoMovie.Click, chkNoPerson.Click, chkNoTmdb.Click, chkMismatch.Click
-        Dim bGood As Boolean = BuildList()
         ' OK is enabled only while at least one category is checked, so accepting always yields a
         ' non-empty list.
-        btnOK.IsEnabled = bGood
+        btnOK.IsEnabled = BuildList()
     End Sub
 
     Private Function BuildList() As Boolean
