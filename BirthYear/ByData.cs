@@ -22,7 +22,7 @@ namespace BirthYear
                 await Task.Run(() => { m_BirthYearList = clsBirthYear.GetBirthyearList(); });
                 Success = true;
             }
-            catch (Exception ex)
+            catch (Exception)
             {
                 Success = false;
             }

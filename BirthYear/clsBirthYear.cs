@@ -28,8 +28,6 @@ namespace BirthYear
             using (Stream responseStream = response.GetResponseStream())
             using (StreamReader reader = new StreamReader(responseStream))
             {
-                tmpList = new SortedList<string, clsByEntry>();
-
                 string Record = reader.ReadLine();
 
                 // Skips the page header up to the first line ending in ")<br>" or ")?<br>", which
@@ -159,13 +157,13 @@ namespace BirthYear
     public class clsByEntry
     {
         public string Name;
-        public System.Collections.Generic.List<string> BirthYears;
-        public System.Collections.Generic.List<string> URL;
+        public List<string> BirthYears;
+        public List<string> URL;
 
         public clsByEntry()
         {
-            this.BirthYears = new System.Collections.Generic.List<string>();
-            this.URL = new System.Collections.Generic.List<string>();
+            BirthYears = new List<string>();
+            URL = new List<string>();
         }
     }
 }
